@@ -46,7 +46,7 @@ Public Class FPaquetes
     ''' facultadValidad False, so Load loads nothing and Shown closes the window.
     ''' </summary>
     Public Sub New(ByVal cadena As String, facultad As String)
-        Me.InitializeComponent()
+        Me.New()
         My.Settings.ChangeConnectionString = cadena
         If facultad = "011" Then facultadValidad = True
     End Sub
