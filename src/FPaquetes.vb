@@ -362,7 +362,7 @@ Public Class FPaquetes
             Case ANCHO_COLUMNA.ANCHO_75
                 dvg_datos.Columns(col_nombre).Width = 75
             Case Else
-                dvg_datos.Columns(col_nombre).Width = 0
+                dvg_datos.Columns(col_nombre).Width = dvg_datos.Columns(col_nombre).MinimumWidth
         End Select
 
         Return dvg_datos
