@@ -37,8 +37,9 @@ Public Class Escolar
             Select Case procedimiento
                 Case "Consulta_PaquetesSaturados"
                     Dim tabla As DataTable = NuevaTabla("clave_carrera", "nombre", "clave_paquete", "#clave_plan_estudios", "#nivel")
+                    Dim paquetes As New HashSet(Of String)
                     For Each g As Grupo In delPeriodo.Where(Function(x) x.Inscritos >= x.Cupo)
-                        If tabla.Select(String.Format("clave_carrera = '{0}' and clave_paquete = '{1}' and clave_plan_estudios = {2} and nivel = {3}", g.Carrera, g.Paquete, g.Plan, g.Nivel)).Length = 0 Then
+                        If paquetes.Add(String.Join("|", g.Carrera, g.Paquete, g.Plan, g.Nivel)) Then
                             tabla.Rows.Add(g.Carrera, g.NombreCarrera, g.Paquete, g.Plan, g.Nivel)
                         End If
                     Next

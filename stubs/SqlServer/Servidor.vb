@@ -38,27 +38,33 @@ Public Module Servidor
         Return CType(oyente.LocalEndpoint, IPEndPoint).Port
     End Function
 
+    ''' <summary>
+    ''' Answers one client until it closes or drops the connection.
+    ''' </summary>
     Private Sub Atiende(ByVal cliente As TcpClient, ByVal escolar As Escolar)
         Using cliente
-            Dim red As NetworkStream = cliente.GetStream()
-            Dim tipo As Byte
-            Dim mensaje As Byte() = LeeMensaje(red, tipo)
-            Do While mensaje IsNot Nothing
-                Dim respuesta As New MemoryStream
-                Dim w As New BinaryWriter(respuesta, Encoding.Unicode)
-                Select Case tipo
-                    Case &H12 ' PRELOGIN: VERSION 15.0, ENCRYPTION not supported.
-                        w.Write(New Byte() {0, 0, 11, 0, 6, 1, 0, 17, 0, 1, &HFF, 15, 0, 0, 0, 0, 0, 2})
-                    Case &H10 ' LOGIN7
-                        EscribeLogin(w)
-                    Case &H3 ' RPC
-                        EscribeRpc(w, New BinaryReader(New MemoryStream(mensaje), Encoding.Unicode), escolar)
-                    Case Else
-                        Exit Do
-                End Select
-                EnviaMensaje(red, respuesta.ToArray())
-                mensaje = LeeMensaje(red, tipo)
-            Loop
+            Try
+                Dim red As NetworkStream = cliente.GetStream()
+                Dim tipo As Byte
+                Dim mensaje As Byte() = LeeMensaje(red, tipo)
+                Do While mensaje IsNot Nothing
+                    Dim respuesta As New MemoryStream
+                    Dim w As New BinaryWriter(respuesta, Encoding.Unicode)
+                    Select Case tipo
+                        Case &H12 ' PRELOGIN: VERSION 15.0, ENCRYPTION not supported.
+                            w.Write(New Byte() {0, 0, 11, 0, 6, 1, 0, 17, 0, 1, &HFF, 15, 0, 0, 0, 0, 0, 2})
+                        Case &H10 ' LOGIN7
+                            EscribeLogin(w)
+                        Case &H3 ' RPC
+                            EscribeRpc(w, New BinaryReader(New MemoryStream(mensaje), Encoding.Unicode), escolar)
+                        Case Else
+                            Exit Do
+                    End Select
+                    EnviaMensaje(red, respuesta.ToArray())
+                    mensaje = LeeMensaje(red, tipo)
+                Loop
+            Catch ex As IOException
+            End Try
         End Using
     End Sub
 
