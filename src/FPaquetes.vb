@@ -573,6 +573,7 @@ Public Class FPaquetes
             contador_actualizar = LIMITE
             lab_puede_actualizar.Text = contador_actualizar.ToString
             lab_puede_actualizar.Refresh()
+            ajusta_renglones = True 'para que se ajuste los renglones
             Actualiza_Alumnos_Inscritos_Pantalla()
 
             renglonSeleccionado = -1
