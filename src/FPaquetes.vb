@@ -72,8 +72,7 @@ Public Class FPaquetes
             Me.Consulta_PaquetesSaturadosTableAdapter.Fill(Me.DataSet1.Consulta_PaquetesSaturados, ciclo, periodo)
             Me.Consulta_MateriasDePaquetesTableAdapter.Fill(Me.DataSet1.Consulta_MateriasDePaquetes, ciclo, periodo)
 
-            Dim dgvPaquetesInicio As Boolean
-            dgvPaquetesInicio = Inicia_DgvPaquetes()
+            Inicia_DgvPaquetes()
 
             timer_refrescar.Interval = 1000 'hacerlo correr cada segundo
             timer_refrescar.Enabled = True
@@ -178,8 +177,7 @@ Public Class FPaquetes
     ''' </summary>
     Private Function Inserta_Renglones_DataTablexCodigo_dgvPaquetes(ByVal obj As DataRow, ByVal DT_gridview As DataTable) As DataTable
 
-        Dim row As DataRow = Nothing
-        row = DT_gridview.NewRow()
+        Dim row As DataRow = DT_gridview.NewRow()
 
         row("clave_carrera") = obj("clave_carrera")
         row("carrera") = obj("nombre")
@@ -194,8 +192,7 @@ Public Class FPaquetes
 
     Private Function Inserta_Renglones_DataTablexCodigo_DgvMateriasDePaquetes(ByVal obj As DataRow, ByVal DT_gridview As DataTable) As DataTable
 
-        Dim row As DataRow = Nothing
-        row = DT_gridview.NewRow()
+        Dim row As DataRow = DT_gridview.NewRow()
 
         row("clave_materia") = obj("clave_materia")
         row("nombre") = obj("nombre")
@@ -221,7 +218,6 @@ Public Class FPaquetes
             dgv_datos.Rows.Clear()
             dgv_datos.Columns.Clear()
         End If
-        DT_datagrid = Nothing
         DT_datagrid = Crea_Columnas_DataTablexCodigo_Paquetes()
         dgv_datos.DataSource = Nothing
         dgv_datos.DataSource = DT_datagrid
@@ -234,7 +230,6 @@ Public Class FPaquetes
             dgv_datos.Rows.Clear()
             dgv_datos.Columns.Clear()
         End If
-        DT_datagrid = Nothing
         DT_datagrid = Crea_Columnas_DataTablexCodigo_MateriasDePaquetes()
         dgv_datos.DataSource = Nothing
         dgv_datos.DataSource = DT_datagrid
