@@ -19,7 +19,7 @@ Public Class FPaquetesTests
     End Function
 
     <Fact>
-    Public Sub J1_ListaLosPaquetesSaturadosDelPeriodo()
+    Public Sub ListaLosPaquetesSaturadosDelPeriodo()
         Using v As New Ventana()
             Dim grid As DataGridView = v.Control(Of DataGridView)("dgvPaquetes")
             Assert.Equal({"011 A", "012 A", "012 C"}, v.Paquetes())
@@ -34,7 +34,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J1_SinPaquetesSaturadosAvisaYMuestraLaEtiqueta()
+    Public Sub SinPaquetesSaturadosAvisaYMuestraLaEtiqueta()
         Using v As New Ventana(datos:=Datos("2019-2020|s1|011|Ingeniería|A|2015|1|1101|Cálculo|01|30|10"))
             Assert.Equal({"Por el momento no hay paquetes saturados, buscando..."}, v.Avisos)
             Assert.True(v.Control(Of Label)("Label1").Visible)
@@ -43,7 +43,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J2_OtraFacultadNoEsValidaYCierraSinCargar()
+    Public Sub OtraFacultadNoEsValidaYCierraSinCargar()
         Using v As New Ventana("012")
             Assert.Equal({"Aplicación no válida..."}, v.Avisos)
             Assert.True(v.Forma.IsDisposed)
@@ -52,7 +52,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J3_ClicMuestraLasMateriasYOtroClicEnLaMismaFilaLasOculta()
+    Public Sub ClicMuestraLasMateriasYOtroClicEnLaMismaFilaLasOculta()
         Using v As New Ventana()
             v.ClicEnPaquete(0)
             Assert.Equal(807, v.Forma.Width)
@@ -67,7 +67,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J3_PaqueteQueLaTablaDeMateriasNoTieneAvisa()
+    Public Sub PaqueteQueLaTablaDeMateriasNoTieneAvisa()
         Using v As New Ventana()
             CType(v.Miembro("DataSet1"), DataSet1).Consulta_MateriasDePaquetes.Clear()
             v.ClicEnPaquete(0)
@@ -77,7 +77,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J4_ActualizaCupoSumaLaCapacidadYRecarga()
+    Public Sub ActualizaCupoSumaLaCapacidadYRecarga()
         Using v As New Ventana()
             v.ClicEnPaquete(1) ' 012 A: 36 enrolled in 1201-01 for 35 places
             v.Control(Of NumericUpDown)("nudCapacidad").Value = 1
@@ -94,7 +94,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J4_CapacidadCeroNoHayCupoQueAumentar()
+    Public Sub CapacidadCeroNoHayCupoQueAumentar()
         Using v As New Ventana()
             v.ClicEnPaquete(0)
             v.Clic("bActualiza")
@@ -104,7 +104,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J4_FallaAlAplicarAvisaYLuegoElError()
+    Public Sub FallaAlAplicarAvisaYLuegoElError()
         Using v As New Ventana(datos:=Datos("2019-2020|s1|011|Ingeniería|A|2015|1|1101|Cálculo|01|32767|32767"))
             v.ClicEnPaquete(0)
             v.Control(Of NumericUpDown)("nudCapacidad").Value = 1
@@ -117,7 +117,7 @@ Public Class FPaquetesTests
     <Theory>
     <InlineData("Z", "1101-01", "No esta disponoble el paquete para ser actualizado")>
     <InlineData("A", "9999-01", "No se logró actualizar el paquete")>
-    Public Sub J4_EstadoDeRechazoAvisaYDevuelveFalse(ByVal paquete As String, ByVal grupo As String, ByVal aviso As String)
+    Public Sub EstadoDeRechazoAvisaYDevuelveFalse(ByVal paquete As String, ByVal grupo As String, ByVal aviso As String)
         Using v As New Ventana()
             Assert.False(v.Actualiza("011", paquete, 2015, 1, 5, grupo))
             Assert.Equal({aviso}, v.Avisos)
@@ -126,7 +126,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J4_SqlExceptionSeMuestraYDevuelveFalse()
+    Public Sub SqlExceptionSeMuestraYDevuelveFalse()
         Using v As New Ventana()
             Dim cerrado As New TcpListener(IPAddress.Loopback, 0)
             cerrado.Start()
@@ -138,7 +138,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J5_RecargarLeeLaBaseYCierraElPanel()
+    Public Sub RecargarLeeLaBaseYCierraElPanel()
         Using v As New Ventana()
             v.ClicEnPaquete(0)
             v.Espera(1100)
@@ -152,7 +152,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J6_LaCuentaBajaCadaSegundoYEnCeroRecarga()
+    Public Sub LaCuentaBajaCadaSegundoYEnCeroRecarga()
         Using v As New Ventana()
             Dim cuenta As Label = v.Control(Of Label)("lab_puede_actualizar")
             v.Espera(2100)
@@ -171,7 +171,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J7_RegresarAngostaLaVentanaYQuitaLaSeleccion()
+    Public Sub RegresarAngostaLaVentanaYQuitaLaSeleccion()
         Using v As New Ventana()
             v.ClicEnPaquete(0)
             v.Clic("b_regresar")
@@ -183,7 +183,7 @@ Public Class FPaquetesTests
     End Sub
 
     <Fact>
-    Public Sub J8_ActualizaCupoSeInvierteBajoElPuntero()
+    Public Sub ActualizaCupoSeInvierteBajoElPuntero()
         Using v As New Ventana()
             Dim boton As Button = v.Control(Of Button)("bActualiza")
             v.Provoca(boton, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, 5, 0))
